@@ -21,7 +21,14 @@ Public Class clsDatabase
     End Structure
 
 
-    Public Property connectionString As String
+    ''' <summary>
+    ''' Every connection is opened on the file named by databaseFilename.
+    ''' </summary>
+    Public ReadOnly Property connectionString As String
+        Get
+            Return "Data Source=" + databaseFilename
+        End Get
+    End Property
     Public Property connection As SQLiteConnection
     Public Property databaseFilename As String
     Public Property connectionIsOpen As Boolean

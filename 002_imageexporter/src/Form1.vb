@@ -30,10 +30,10 @@ Public Class Form1
                 ' An f_type of 1 saves as JPEG. Every other value, including 0, saves as PNG.
                 If CInt(row("f_type")) = 1 Then
                     filename &= ".jpg"
-                    img.Save(String.Format("media\{0}", filename), System.Drawing.Imaging.ImageFormat.Jpeg)
+                    img.Save(Path.Combine("media", filename), System.Drawing.Imaging.ImageFormat.Jpeg)
                 Else
                     filename &= ".png"
-                    img.Save(String.Format("media\{0}", filename), System.Drawing.Imaging.ImageFormat.Png)
+                    img.Save(Path.Combine("media", filename), System.Drawing.Imaging.ImageFormat.Png)
                 End If
             End Using
             ' Messages are pumped only when the clock second changes, which keeps the form
