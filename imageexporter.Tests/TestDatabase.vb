@@ -10,6 +10,7 @@ Module TestDatabase
         Dim folder As String = Path.Combine(Path.GetTempPath(), "imageexporter-" + Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Directory.SetCurrentDirectory(folder)
+        sessionId = 0
         For Each database As clsDatabase In {cDatabase, cLogDatabase, cComboboxHistoryDatabase}
             database.databaseFilename = Path.Combine(folder, "data.db")
         Next

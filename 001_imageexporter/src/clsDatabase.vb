@@ -146,12 +146,12 @@ Public Class clsDatabase
     ''' <summary>
     ''' pColumns and pData are placed into the statement as given. pData holds the placeholders that
     ''' pParameterData binds. A local connection is used, so the connection property is left
-    ''' untouched.
+    ''' untouched. Returns the new row's id.
     ''' </summary>
     Public Function insert(pTable As String, pColumns As String, pData As String, ParamArray pParameterData() As strParameter) As Integer
         Dim cmd As SQLiteCommand
         Dim parameter As SQLiteParameter
-        Dim affectedRows As Integer
+        Dim newId As Integer
         Dim sql As String
         Dim connection As SQLiteConnection
 
@@ -168,11 +168,12 @@ Public Class clsDatabase
             Next
         End If
 
-        affectedRows = cmd.ExecuteNonQuery()
+        cmd.ExecuteNonQuery()
+        newId = connection.LastInsertRowId
         connection.Close()
         connection.Dispose()
 
-        Return affectedRows
+        Return newId
 
     End Function
 
@@ -244,14 +245,14 @@ Public Class clsDatabase
 
     End Function
     ''' <summary>
-    ''' WHERE and ORDER BY are left out when their argument is "". The trailing ';' is added only
-    ''' together with ORDER BY.
+    ''' An empty pSelect reads every column. WHERE and ORDER BY are left out when their argument is
+    ''' "". The trailing ';' is added only together with ORDER BY.
     ''' </summary>
     Public Function getRecords(pSelect As String, pFrom As String, pWhere As String, pOrderBy As String, ParamArray pParameterData() As strParameter) As DataRowCollection
         Dim sql As String
         Dim records As DataRowCollection
 
-        sql = "SELECT " + pSelect + " FROM " + pFrom
+        sql = "SELECT " + If(pSelect = "", "*", pSelect) + " FROM " + pFrom
         If (pWhere <> "") Then
             sql = sql + " WHERE " + pWhere
         End If

@@ -103,7 +103,18 @@ Public Class clsMail
     '
     'Update----------------
     Public Function update() As Integer
-
+        ' Every column of the row whose mailId equals id is rewritten with the current values.
+        update = cDatabase.update(thisTable,
+                                "messageId=@messageId,fromEmailAddress=@fromEmailAddress,fromName=@fromName,toEmailAddress=@toEmailAddress,toName=@toName,[date]=@date,subject=@subject",
+                                "mailId=@mailId",
+                                 New clsDatabase.strParameter("@mailId", id),
+                                 New clsDatabase.strParameter("@messageId", messageId),
+                                 New clsDatabase.strParameter("@fromEmailAddress", fromEmailAddress),
+                                 New clsDatabase.strParameter("@fromName", fromName),
+                                 New clsDatabase.strParameter("@toEmailAddress", toEmailAddress),
+                                 New clsDatabase.strParameter("@toName", toName),
+                                 New clsDatabase.strParameter("@date", [date]),
+                                 New clsDatabase.strParameter("@subject", [subject]))
     End Function
 
 End Class

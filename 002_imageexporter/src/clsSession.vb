@@ -132,9 +132,9 @@ Public Class clsSession
     End Function
 
     Public Function startSession() As strResult
-        ' The new id is returned in data and also set on id. This local hides
-        ' modSpecific.sessionId, which is left unchanged.
-        Dim sessionId As Integer = insert()
+        ' The new id is returned in data and also set on id and on modSpecific.sessionId, which
+        ' log and audit rows and finishSession read.
+        sessionId = insert()
         Return New strResult(0, "OK", sessionId)
     End Function
 
