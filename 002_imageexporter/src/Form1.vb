@@ -23,9 +23,7 @@ Public Class Form1
         For Each row As DataRow In rows
             ProgressBar1.Increment(1)
             Dim bytes() As Byte = row("f_main")
-            Dim img As Image
-            Using imageMs As New MemoryStream(bytes)
-                img = Image.FromStream(imageMs)
+            Using imageMs As New MemoryStream(bytes), img As Image = Image.FromStream(imageMs)
                 Dim filename As String = row("f_name")
                 ' An f_type of 1 saves as JPEG. Every other value, including 0, saves as PNG.
                 If CInt(row("f_type")) = 1 Then

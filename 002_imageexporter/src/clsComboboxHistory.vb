@@ -153,11 +153,11 @@ Public Class clsComboboxHistory
     Public Function populateCombobox(pCombobox As ComboBox, pMaximumEntries As Integer) As strResult
         ' Items are appended without clearing the box, and the limit is checked against the box's
         ' total count, so items already present count toward it. An empty box with a limit of 10
-        ' and 25 rows gets the 10 newest values. A limit of 0 or below is never matched, so every
-        ' row is added.
+        ' and 25 rows gets the 10 newest values, and a box already at or over the limit gets one. A
+        ' limit of 0 or below is never matched, so every row is added.
         For Each datarow1 As DataRow In getRecords1()
             pCombobox.Items.Add(datarow1("value"))
-            If pCombobox.Items.Count = pMaximumEntries Then Exit For
+            If pMaximumEntries > 0 AndAlso pCombobox.Items.Count >= pMaximumEntries Then Exit For
         Next
         ' The result is always OK; nothing here reports a failure.
         populateCombobox = New strResult("OK")

@@ -45,10 +45,10 @@ Public Module modGeneral
     End Function
 
     Public Function getImageFromBytes(pBytes As Byte()) As Image
-        Using ms As New IO.MemoryStream(pBytes)
+        Using ms As New IO.MemoryStream(pBytes), source As Image = Image.FromStream(ms)
             ' The image is copied into a new Bitmap because an image read with FromStream needs
             ' its stream open, and this stream is disposed on return.
-            Return New Bitmap(Image.FromStream(ms))
+            Return New Bitmap(source)
         End Using
     End Function
 
@@ -90,8 +90,7 @@ Public Module modGeneral
     End Function
 
     Public Function saveImageBytesToFile(pBytes As Byte(), pFilename As String) As strResult
-        Using ms As New IO.MemoryStream(pBytes)
-            Dim img As Image = Image.FromStream(ms)
+        Using ms As New IO.MemoryStream(pBytes), img As Image = Image.FromStream(ms)
             ' The format comes from the last three characters. Names ending in anything but jpg or
             ' png are not written, and names shorter than three characters throw.
             Dim ext As String = pFilename.Substring(pFilename.Length - 3).ToLower
