@@ -89,7 +89,7 @@ Public Class clsDatabase
     ''' </summary>
     Public Function executeSql(pSql As String, ParamArray pParameterData() As strParameter) As DataRowCollection
         Dim cmd As SQLiteCommand
-        Dim reader As SQLiteDataReader
+        Dim reader As SQLiteDataReader = Nothing
         Dim records As DataRowCollection = Nothing
         Dim parameter As SQLiteParameter
 
@@ -109,15 +109,18 @@ Public Class clsDatabase
             Next
         End If
 
-        reader = cmd.ExecuteReader()
+        Try
+            reader = cmd.ExecuteReader()
 
-        Dim dt As New DataTable()
-        dt.Load(reader)
+            Dim dt As New DataTable()
+            dt.Load(reader)
 
-        records = dt.Rows()
-
-        connection.Close()
-        connection.Dispose()
+            records = dt.Rows()
+        Finally
+            If reader IsNot Nothing Then reader.Close()
+            connection.Close()
+            connection.Dispose()
+        End Try
 
         Return records
 
@@ -134,9 +137,12 @@ Public Class clsDatabase
         connection = New SQLiteConnection(connectionString)
         connection.Open()
         cmd = New SQLiteCommand(pSql, connection)
-        affectedRows = cmd.ExecuteNonQuery()
-        connection.Close()
-        connection.Dispose()
+        Try
+            affectedRows = cmd.ExecuteNonQuery()
+        Finally
+            connection.Close()
+            connection.Dispose()
+        End Try
 
         Return affectedRows
 
@@ -168,10 +174,13 @@ Public Class clsDatabase
             Next
         End If
 
-        cmd.ExecuteNonQuery()
-        newId = connection.LastInsertRowId
-        connection.Close()
-        connection.Dispose()
+        Try
+            cmd.ExecuteNonQuery()
+            newId = connection.LastInsertRowId
+        Finally
+            connection.Close()
+            connection.Dispose()
+        End Try
 
         Return newId
 
@@ -287,10 +296,12 @@ Public Class clsDatabase
             Next
         End If
 
-        affectedRows = cmd.ExecuteNonQuery()
-
-        connection.Close()
-        connection.Dispose()
+        Try
+            affectedRows = cmd.ExecuteNonQuery()
+        Finally
+            connection.Close()
+            connection.Dispose()
+        End Try
 
         Return affectedRows
 

@@ -169,10 +169,8 @@ Public Class clsSession
     Public Function startSession() As modGeneral.strResult
         Dim result As New modGeneral.strResult
 
-        insert()
-        ' The id is taken as the highest id in Session. That is this session's row only while no
-        ' other insert lands between these two calls.
-        id = cDatabase.getRecord("max(id)", "Session", "", "").Item(0)
+        ' insert returns the id the database gave this session's new row.
+        id = insert()
         ' sessionId is the module-level value in modSpecific that other records refer to.
         sessionId = id
         Debug.WriteLine("   > sessionId: " + sessionId.ToString)

@@ -27,10 +27,9 @@ Public Module modGeneral
 
     Public Function getImageFromBytes(pBytes As Byte()) As Image
 
-        Using ms As New MemoryStream(pBytes)
+        Using ms As New MemoryStream(pBytes), editImage As Image = Image.FromStream(ms)
             ' The image is copied into a new Bitmap because an image read from a stream needs that
             ' stream open for its lifetime. The copy outlives the disposed MemoryStream.
-            Dim editImage = Image.FromStream(ms)
             Dim preview = New Bitmap(editImage, editImage.Width, editImage.Height)
             Return preview
         End Using
