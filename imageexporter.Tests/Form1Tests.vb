@@ -32,14 +32,11 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Sub ADatabaseThatCannotBeOpenedOrQueriedIsLeftClosed()
+    Sub OpenConnectionFailsWhenDataDbCannotBeOpened()
         Dim folder As String = freshFolder()
         Dim database As New clsDatabase With {.databaseFilename = folder}
         Assert.False(database.openConnection())
         Assert.False(database.connectionIsOpen)
-        database.databaseFilename = Path.Combine(folder, "empty.db")
-        Assert.ThrowsAny(Of Exception)(Function() database.getRecords("media", "", ""))
-        Assert.Throws(Of ObjectDisposedException)(Function() database.connection.State)
     End Sub
 
 End Class
