@@ -14,11 +14,11 @@ Friend Class clsAudit
     Public Property cDatabase As clsDatabase
 
     Public Function insert(pdate As String, ptable As String, pReferenceId As Integer, pfield As String, pvalueFrom As String, pvalueTo As String, psessionId As Integer) As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
         ' TABLE is an SQL keyword, so the column is bracketed. The @table placeholder needs no
         ' brackets.
-        affectedRows = cDatabase.insert("audit",
+        newId = cDatabase.insert("audit",
             "date, [table], referenceId, field, valueFrom, valueTo, sessionId",
             "@date, @table, @referenceId, @field, @valueFrom, @valueTo, @sessionId",
             New clsDatabase.strParameter("@date", pdate),
@@ -29,7 +29,7 @@ Friend Class clsAudit
             New clsDatabase.strParameter("@valueTo", pvalueTo),
             New clsDatabase.strParameter("@sessionId", psessionId))
 
-        Return affectedRows
+        Return newId
 
     End Function
     Public Function insert() As Integer

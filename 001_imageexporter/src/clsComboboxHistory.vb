@@ -13,10 +13,10 @@ Public Class clsComboboxHistory
     Public Property cDatabase As clsDatabase
 
     Public Function insert(pusername As String, pdate As String, pform As String, pcombobox As String, pvalue As String) As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
         ' id is not written. Form and combo box are stored as names, not references.
-        affectedRows = cDatabase.insert("comboboxHistory",
+        newId = cDatabase.insert("comboboxHistory",
             "username, date, form, combobox, value",
             "@username, @date, @form, @combobox, @value",
             New clsDatabase.strParameter("@username", pusername),
@@ -25,7 +25,7 @@ Public Class clsComboboxHistory
             New clsDatabase.strParameter("@combobox", pcombobox),
             New clsDatabase.strParameter("@value", pvalue))
 
-        Return affectedRows
+        Return newId
     End Function
     Public Function insert() As Integer
         Dim result As Integer

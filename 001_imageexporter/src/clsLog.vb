@@ -1,5 +1,3 @@
-Imports System.Data.SQLite
-
 ''' <summary>
 ''' One row of the log table. cDatabase must be set before any database call.
 ''' </summary>
@@ -14,15 +12,15 @@ Public Class clsLog
     Public Property cDatabase As clsDatabase
 
     Public Function insert(pdate As String, ptype As String, pdetail As String, psessionId As Integer) As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
         ' id is not written. The database supplies it.
-        affectedRows = cDatabase.insert("log", "date, type, detail, sessionId", "@date, @type, @detail, @sessionId",
+        newId = cDatabase.insert("log", "date, type, detail, sessionId", "@date, @type, @detail, @sessionId",
             New clsDatabase.strParameter("@date", pdate),
             New clsDatabase.strParameter("@type", ptype),
             New clsDatabase.strParameter("@detail", pdetail),
             New clsDatabase.strParameter("@sessionId", psessionId))
-        Return affectedRows
+        Return newId
     End Function
     Public Function insert() As Integer
         Dim result As Integer

@@ -14,11 +14,11 @@ Public Class clsMail
     Public Property cDatabase As clsDatabase
 
     Public Function insert(pMessageId As String, pFromEmailAddress As String, pFromName As String, pToEmailAddress As String, pToName As String, pDate As String, pSubject As String) As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
         ' Values are stored exactly as given. date is free text, not a timestamp, and id is not
         ' written.
-        affectedRows = cDatabase.insert("mail",
+        newId = cDatabase.insert("mail",
             "messageId, fromEmailAddress, fromName, toEmailAddress, toName, date, subject",
             "@messageId, @fromEmailAddress, @fromName, @toEmailAddress, @toName, @date, @subject",
             New clsDatabase.strParameter("@messageId", pMessageId),
@@ -29,14 +29,14 @@ Public Class clsMail
             New clsDatabase.strParameter("@date", pDate),
             New clsDatabase.strParameter("@subject", pSubject))
 
-        Return affectedRows
+        Return newId
     End Function
     Public Function insert() As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
-        affectedRows = insert(messageId, fromEmailAddress, fromName, toEmailAddress, toName, [date], subject)
+        newId = insert(messageId, fromEmailAddress, fromName, toEmailAddress, toName, [date], subject)
 
-        Return affectedRows
+        Return newId
     End Function
 
 

@@ -17,10 +17,10 @@ Public Class clsMovieDetails
 
 
     Public Function insert(pname As String, pyear As Integer, pgenres As String, pimage As String, pimageURL As String, pytsURL As String, pimdbRating As Single, psynopsis As String) As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
         ' id is not written. imdbRating is bound as a Single.
-        affectedRows = cDatabase.insert("movieDetails",
+        newId = cDatabase.insert("movieDetails",
             "name, year, genres, image, imageURL, ytsURL, imdbRating, synopsis",
             "@name, @year, @genres, @image, @imageURL, @ytsURL, @imdbRating, @synopsis",
             New clsDatabase.strParameter("@name", pname),
@@ -34,15 +34,15 @@ Public Class clsMovieDetails
 
         '#####################################
 
-        Return affectedRows
+        Return newId
 
     End Function
     Public Function insert() As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
-        affectedRows = insert(name, year, genres, image, imageURL, ytsURL, imdbRating, synopsis)
+        newId = insert(name, year, genres, image, imageURL, ytsURL, imdbRating, synopsis)
 
-        Return affectedRows
+        Return newId
 
     End Function
 

@@ -32,9 +32,9 @@ Public Class clsSession
     ''' id is not written. The database supplies it.
     ''' </summary>
     Public Function insert(pusername As String, pcomputerName As String, pdateStarted As String, papplicationName As String, pversion As String, pDateFinished As String) As Integer
-        Dim affectedRows As Integer
+        Dim newId As Integer
 
-        affectedRows = cDatabase.insert("Session",
+        newId = cDatabase.insert("Session",
             "user, computer, dateStarted, application, version, dateFinished",
             "@username, @computerName, @dateStarted, @applicationName, @version, @dateFinished",
             New clsDatabase.strParameter("@username", pusername),
@@ -43,7 +43,7 @@ Public Class clsSession
             New clsDatabase.strParameter("@applicationName", papplicationName),
             New clsDatabase.strParameter("@version", pversion),
             New clsDatabase.strParameter("@dateFinished", pDateFinished))
-        Return affectedRows
+        Return newId
     End Function
     Public Function insert() As Integer
         Dim result As Integer

@@ -5,23 +5,23 @@ Public Module modGeneral
     Public baseDir As String
 
     Public Function getYmd(pDate As DateTime, pIncludeTime As Boolean, Optional pIncludeSeconds As Boolean = False) As String
-        Dim sql As String = ""
+        Dim result As String = ""
 
         ' Day and month are zero-padded to two digits, then the four-digit year and a trailing
         ' space, even without time. Day 5 and month 3 start the text with "0503".
-        sql = sql + Right("0" + pDate.Day.ToString, 2)
-        sql = sql + Right("0" + pDate.Month.ToString, 2)
-        sql = sql + pDate.Year.ToString + " "
+        result = result + Right("0" + pDate.Day.ToString, 2)
+        result = result + Right("0" + pDate.Month.ToString, 2)
+        result = result + pDate.Year.ToString + " "
         If (pIncludeTime) Then
             ' Short time follows the current culture. Seconds without time give the date followed
             ' by ":09" for second 9.
-            sql = sql + pDate.ToShortTimeString()
+            result = result + pDate.ToShortTimeString()
         End If
         If (pIncludeSeconds) Then
-            sql = sql + ":" + Right("00" + pDate.Second.ToString, 2)
+            result = result + ":" + Right("00" + pDate.Second.ToString, 2)
         End If
 
-        Return sql
+        Return result
     End Function
 
 
