@@ -19,7 +19,7 @@ Public Class Form1
         Directory.CreateDirectory("media")
         Dim rows As DataRowCollection = cDatabase.getRecords("media", "", "")
 
-        Dim ss As Integer = 0
+        Dim lastSecond As Integer = 0
         For Each row As DataRow In rows
             ProgressBar1.Increment(1)
             Dim bytes() As Byte = row("f_main")
@@ -36,8 +36,8 @@ Public Class Form1
             End Using
             ' Messages are pumped only when the clock second changes, which keeps the form
             ' responsive without calling DoEvents for every row.
-            If Not ss = Now.Second Then
-                ss = Now.Second
+            If Not lastSecond = Now.Second Then
+                lastSecond = Now.Second
                 Application.DoEvents()
             End If
         Next

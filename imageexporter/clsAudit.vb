@@ -1,6 +1,4 @@
 Option Explicit On 
-Imports System.Data.SQLite
-Imports System.Xml.Serialization
 
 ''' <summary>
 ''' One row of the audit table. It uses the log database connection, not the film database.

@@ -113,23 +113,22 @@ Public Class clsComboboxHistory
     Public Function insertUpdate() As strResult
         ' A separate instance does the lookup, so this object's properties are only read as keys
         ' and are never changed.
-        Dim c1 As New clsComboboxHistory
-        c1.getRecord("username=@username and form=@form and combobox=@combobox and value=@value", "",
+        Dim existing As New clsComboboxHistory
+        existing.getRecord("username=@username and form=@form and combobox=@combobox and value=@value", "",
                                                  New clsDatabase.strParameter("@username", username),
                                                  New clsDatabase.strParameter("@form", form),
                                                  New clsDatabase.strParameter("@combobox", combobox),
                                                  New clsDatabase.strParameter("@value", value))
         ' id stays 0 when nothing matched, because getRecord only calls populate on a hit. A value
         ' entered again refreshes its date instead of adding a duplicate row.
-        If c1.id = 0 Then
+        If existing.id = 0 Then
             ' This object's date property is ignored. Both paths stamp the current time.
-            Dim id = c1.insert(username, getYmd(Now, True, True), form, combobox, value)
-            insertUpdate = New strResult(0, "inserted", id)
+            insertUpdate = New strResult(0, "inserted", existing.insert(username, getYmd(Now, True, True), form, combobox, value))
         Else
-            c1.date = getYmd(Now, True, True)
+            existing.date = getYmd(Now, True, True)
             ' The other columns keep the values just loaded, so only date changes.
-            c1.update()
-            insertUpdate = New strResult(0, "updated", c1.id)
+            existing.update()
+            insertUpdate = New strResult(0, "updated", existing.id)
         End If
     End Function
     '

@@ -82,8 +82,7 @@ Public Class clsLog
     End Function
 
     Public Function getRecord(pWhere As String, pOrderBy As String, ParamArray pParameters() As clsDatabase.strParameter) As DataRow
-        Dim row As DataRow = getRecord(select1, pWhere, pOrderBy, pParameters)
-        Return row
+        Return getRecord(select1, pWhere, pOrderBy, pParameters)
     End Function
 
     Public Function getRecords(pSelect As String, pWhere As String, pOrderBy As String, ParamArray pParameters() As clsDatabase.strParameter) As DataRowCollection
@@ -91,13 +90,12 @@ Public Class clsLog
     End Function
 
     Public Function getRecords(pWhere As String, pOrderBy As String, ParamArray pParameters() As clsDatabase.strParameter) As DataRowCollection
-        Dim rows As DataRowCollection = cDatabase.getRecords(select1, from1, pWhere, pOrderBy, pParameters)
-        Return rows
+        Return cDatabase.getRecords(select1, from1, pWhere, pOrderBy, pParameters)
     End Function
 
     Public Function update() As Integer
         ' Every column is written for the row whose logId equals id.
-        Dim changes As Integer = cDatabase.update(thisTable,
+        Return cDatabase.update(thisTable,
                                 "date=@date,type=@type,detail=@detail,sessionId=@sessionId",
                                 "logId=@logId",
                                 {New clsDatabase.strParameter With {.name = "@logId", .value = id},
@@ -105,8 +103,6 @@ Public Class clsLog
                                  New clsDatabase.strParameter With {.name = "@type", .value = type},
                                  New clsDatabase.strParameter With {.name = "@detail", .value = detail},
                                  New clsDatabase.strParameter With {.name = "@sessionId", .value = sessionId}})
-
-        Return changes
     End Function
 
     Public Function logInfo(pDetail As String) As strResult

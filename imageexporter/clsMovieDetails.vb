@@ -1,6 +1,4 @@
 Option Explicit On 
-Imports System.Data.SQLite
-Imports System.Xml.Serialization
 
 ''' <summary>
 ''' One row of the movieDetails table. insertUpdate adds the film or updates the stored row that has

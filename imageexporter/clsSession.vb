@@ -101,8 +101,7 @@ Public Class clsSession
     End Function
 
     Public Function getRecord(pWhere As String, pOrderBy As String, ParamArray pParameters() As clsDatabase.strParameter) As DataRow
-        Dim row As DataRow = getRecord(select1, pWhere, pOrderBy, pParameters)
-        Return row
+        Return getRecord(select1, pWhere, pOrderBy, pParameters)
     End Function
 
     Public Function getRecords(pSelect As String, pWhere As String, pOrderBy As String, ParamArray pParameters() As clsDatabase.strParameter) As DataRowCollection
@@ -110,14 +109,13 @@ Public Class clsSession
     End Function
 
     Public Function getRecords(pWhere As String, pOrderBy As String, ParamArray pParameters() As clsDatabase.strParameter) As DataRowCollection
-        Dim rows As DataRowCollection = cDatabase.getRecords(select1, from1, pWhere, pOrderBy, pParameters)
-        Return rows
+        Return cDatabase.getRecords(select1, from1, pWhere, pOrderBy, pParameters)
     End Function
 
     Public Function update() As Integer
         ' All six columns are written for the row whose sessionId equals id, so load or insert
         ' first to set id.
-        Dim changes As Integer = cDatabase.update(thisTable,
+        Return cDatabase.update(thisTable,
                                 "user=@user,computer=@computer,dateStarted=@dateStarted,application=@application,version=@version,dateFinished=@dateFinished",
                                 "sessionId=@sessionId",
                                 {New clsDatabase.strParameter("@sessionId", id),
@@ -127,8 +125,6 @@ Public Class clsSession
                                  New clsDatabase.strParameter("@application", application),
                                  New clsDatabase.strParameter("@version", version),
                                  New clsDatabase.strParameter("@dateFinished", dateFinished)})
-
-        Return changes
     End Function
 
     Public Function startSession() As strResult

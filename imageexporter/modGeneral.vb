@@ -53,8 +53,7 @@ Public Module modGeneral
     End Function
 
     Public Function getImageFromBase64(pString As String) As Image
-        Dim base64Bytes As Byte() = Convert.FromBase64String(pString)
-        Return getImageFromBytes(base64Bytes)
+        Return getImageFromBytes(Convert.FromBase64String(pString))
     End Function
 
     Public Function getBase64FromImage(pImage As Image) As String
